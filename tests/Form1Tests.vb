@@ -1,0 +1,52 @@
+Imports System.IO
+Imports System.Net
+Imports System.Net.Sockets
+Imports System.Text.RegularExpressions
+Imports System.Threading
+Imports System.Windows.Forms
+Imports Xunit
+
+' The real Form1, shown under Xvfb; the local data folder is a fresh temporary one, and the SQL
+' Server stand-in of stubs/ listens on a free port.
+Public Class Form1Tests
+    Private Shared ReadOnly LogFolder As String
+    Private Shared ReadOnly Port As Integer
+
+    Shared Sub New()
+        Dim data As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", data)
+        LogFolder = Path.Combine(data, "SytaVan", "TestConnessioni")
+        Dim listener As New TcpListener(IPAddress.Loopback, 0)
+        listener.Start()
+        Port = CType(listener.LocalEndpoint, IPEndPoint).Port
+        Dim server As New Thread(Sub() SqlServer.SqlServerStandIn.Serve(listener))
+        server.IsBackground = True
+        server.Start()
+    End Sub
+
+    <Fact>
+    Public Sub StartOpensWindowAndMakesLogFolder()
+        Using form As New TestConnessioniNet.Form1()
+            form.Show()
+            Assert.True(Directory.Exists(LogFolder))
+            Assert.NotNull(form.Icon)
+            Assert.StartsWith("Questo programma", form.Controls("Label1").Text)
+        End Using
+    End Sub
+
+    <Theory>
+    <InlineData("cmdTest", False)>
+    <InlineData("cmdTest1", True)>
+    Public Sub TestButtonLogsTenRoundsAndSavesLog(ByVal button As String, ByVal query As Boolean)
+        Using form As New TestConnessioniNet.Form1()
+            form.Show()
+            form.Controls("edConn").Text = "Server=localhost," & Port & ";Database=PROVA;UID=sa;pwd=;Connect Timeout=5;"
+            CType(form.Controls(button), Button).PerformClick()
+            Dim log As String = form.Controls("edLog").Text
+            Assert.Equal(10, Regex.Matches(log, "Connesso in .* disconnesso in ").Count)
+            Assert.Equal(If(query, 10, 0), Regex.Matches(log, "tempo query").Count)
+            Assert.Contains("Test ultimato", log)
+            Assert.StartsWith(File.ReadAllText(Path.Combine(LogFolder, "TestConnessioniNet.log")), log)
+        End Using
+    End Sub
+End Class
