@@ -44,7 +44,7 @@ Public Class Form1
 
     Private Sub cmdOpenLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOpenLog.Click
         Try
-            System.Diagnostics.Process.Start("explorer", strPath)
+            System.Diagnostics.Process.Start("explorer", """" + strPath + """")
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Messaggio da TestConnessionNet")
         End Try

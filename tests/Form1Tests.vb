@@ -49,4 +49,24 @@ Public Class Form1Tests
             Assert.StartsWith(File.ReadAllText(Path.Combine(LogFolder, "TestConnessioniNet.log")), log)
         End Using
     End Sub
+
+    <Fact>
+    Public Sub OpenLogStartsExplorerWithWholeLogFolder()
+        ' A recording explorer, first on the PATH.
+        Dim bin As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
+        Dim received As String = Path.Combine(bin, "received")
+        Directory.CreateDirectory(bin)
+        File.WriteAllText(Path.Combine(bin, "explorer"), "#!/bin/sh" & vbLf & "printf '%s' ""$1"" > """ & received & ".new"" && mv """ & received & ".new"" """ & received & """" & vbLf)
+        Process.Start("chmod", "+x " & Path.Combine(bin, "explorer")).WaitForExit()
+        Environment.SetEnvironmentVariable("PATH", bin & ":" & Environment.GetEnvironmentVariable("PATH"))
+        Using form As New TestConnessioniNet.Form1()
+            form.Show()
+            CType(form.Controls("cmdOpenLog"), Button).PerformClick()
+        End Using
+        Dim deadline As DateTime = DateTime.Now.AddSeconds(10)
+        While Not File.Exists(received) AndAlso DateTime.Now < deadline
+            Thread.Sleep(100)
+        End While
+        Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\SytaVan\TestConnessioni", File.ReadAllText(received))
+    End Sub
 End Class
