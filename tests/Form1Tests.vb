@@ -10,7 +10,7 @@ Imports Xunit
 ' Server stand-in of stubs/ listens on a free port.
 Public Class Form1Tests
     Private Shared ReadOnly LogFolder As String
-    Private Shared ReadOnly Port As Integer
+    Private Shared ReadOnly StandIn As String
 
     Shared Sub New()
         Dim data As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())
@@ -18,7 +18,7 @@ Public Class Form1Tests
         LogFolder = Path.Combine(data, "SytaVan", "TestConnessioni")
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
-        Port = CType(listener.LocalEndpoint, IPEndPoint).Port
+        StandIn = "Server=localhost," & CType(listener.LocalEndpoint, IPEndPoint).Port & ";Database=PROVA;UID=sa;pwd=;Connect Timeout=5;"
         Dim server As New Thread(Sub() SqlServer.SqlServerStandIn.Serve(listener))
         server.IsBackground = True
         server.Start()
@@ -40,13 +40,27 @@ Public Class Form1Tests
     Public Sub TestButtonLogsTenRoundsAndSavesLog(ByVal button As String, ByVal query As Boolean)
         Using form As New TestConnessioniNet.Form1()
             form.Show()
-            form.Controls("edConn").Text = "Server=localhost," & Port & ";Database=PROVA;UID=sa;pwd=;Connect Timeout=5;"
-            CType(form.Controls(button), Button).PerformClick()
+            form.Controls("edConn").Text = StandIn
+            Assert.Null(Click(form, button))
             Dim log As String = form.Controls("edLog").Text
             Assert.Equal(10, Regex.Matches(log, "Connesso in .* disconnesso in ").Count)
             Assert.Equal(If(query, 10, 0), Regex.Matches(log, "tempo query").Count)
             Assert.Contains("Test ultimato", log)
             Assert.StartsWith(File.ReadAllText(Path.Combine(LogFolder, "TestConnessioniNet.log")), log)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub QueryErrorEndsInMessageBoxAndSavesNoLog()
+        Dim logFile As String = Path.Combine(LogFolder, "TestConnessioniNet.log")
+        Using form As New TestConnessioniNet.Form1()
+            form.Show()
+            File.Delete(logFile)
+            form.Controls("edConn").Text = StandIn
+            form.Controls("edQuery").Text = "SELECT * FROM nessuna"
+            Assert.Equal("Messaggio da TestConnessionNet", Click(form, "cmdTest1"))
+            Assert.DoesNotContain("Test ultimato", form.Controls("edLog").Text)
+            Assert.False(File.Exists(logFile))
         End Using
     End Sub
 
@@ -61,7 +75,7 @@ Public Class Form1Tests
         Environment.SetEnvironmentVariable("PATH", bin & ":" & Environment.GetEnvironmentVariable("PATH"))
         Using form As New TestConnessioniNet.Form1()
             form.Show()
-            CType(form.Controls("cmdOpenLog"), Button).PerformClick()
+            Assert.Null(Click(form, "cmdOpenLog"))
         End Using
         Dim deadline As DateTime = DateTime.Now.AddSeconds(10)
         While Not File.Exists(received) AndAlso DateTime.Now < deadline
@@ -69,4 +83,21 @@ Public Class Form1Tests
         End While
         Assert.Equal(Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData) & "\SytaVan\TestConnessioni", File.ReadAllText(received))
     End Sub
+
+    ''' <summary>Clicks the button; returns the caption of the message box that the click showed,
+    ''' closed here, or Nothing when it showed none.</summary>
+    Private Shared Function Click(ByVal form As Form, ByVal button As String) As String
+        Dim caption As String = Nothing
+        Using closer As New Windows.Forms.Timer()
+            AddHandler closer.Tick, Sub()
+                                        For Each box As Form In Application.OpenForms
+                                            If box IsNot form Then caption = box.Text : box.Close() : Exit For
+                                        Next
+                                    End Sub
+            closer.Interval = 200
+            closer.Start()
+            CType(form.Controls(button), Button).PerformClick()
+        End Using
+        Return caption
+    End Function
 End Class
