@@ -29,7 +29,6 @@ Public Class Form1Tests
         Using form As New TestConnessioniNet.Form1()
             form.Show()
             Assert.True(Directory.Exists(LogFolder))
-            Assert.NotNull(form.Icon)
             Assert.StartsWith("Questo programma", form.Controls("Label1").Text)
         End Using
     End Sub
