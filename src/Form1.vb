@@ -129,6 +129,8 @@ Public Class Form1
             edLog.Text = edLog.Text + vbCrLf + "Il risultato del test è stato salvato anche in '" + strPath + "\TestConnessioniNet.log'"
         Catch ex As Exception
             MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Messaggio da TestConnessionNet")
+        Finally
+            conn.Close()
         End Try
     End Sub
 End Class
