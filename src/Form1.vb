@@ -1,4 +1,3 @@
-Imports Microsoft.Win32
 Imports System.Data.SqlClient
 Imports System.IO
 
@@ -54,9 +53,8 @@ Public Class Form1
         Dim conn As New SqlClient.SqlConnection
         conn.ConnectionString = edConn.Text.Trim
         Dim tsc As TimeSpan
-        Dim nOpen, nFill, nClose, nQuery As Double
+        Dim nOpen, nClose, nQuery As Double
         nOpen = 0
-        nFill = 0
         nClose = 0
         Dim tOpen, tFill, tClose, tStart As New DateTime
         Dim strLog As String = ""
